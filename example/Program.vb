@@ -1,5 +1,4 @@
 Imports Fennoren.Shopaid.Interfaces
-Imports System.Globalization
 ''' <summary>
 ''' Does the host's part after a sale, for the bill named on the command line.
 ''' </summary>
@@ -12,7 +11,7 @@ Module Program
         Dim Plugin As ITransactionSMS = New TalveVan
         Plugin.StoreCode = CInt(Args(0))
         Plugin.TerminalNumber = CInt(Args(1))
-        Plugin.TransactionDate = Date.ParseExact(Args(2), "yyyy-MM-dd", CultureInfo.InvariantCulture)
+        Plugin.TransactionDate = Date.ParseExact(Args(2), "yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         Plugin.TransactionSeries = Args(3)
         Plugin.TransactionNumber = CInt(Args(4))
         Plugin.SendSMS()
