@@ -67,8 +67,8 @@ Public Class TalveVan
             ' bill's XML.
             Result = Cmd.ExecuteScalar.ToString
 
+            SMSXML = New Xml.XmlDocument
             If Result <> "" Then
-                SMSXML = New Xml.XmlDocument
                 SMSXML.LoadXml(Result)
             End If
 
