@@ -85,7 +85,7 @@ Public Class TalveVan
                 ' Catch logs this block's ErrChk.
                 Message += vbCrLf + " Name " + SMSNode.Attributes("CustomerName").Value + vbCrLf + " Mobile No: " + SMSNode.Attributes("CAMobile").Value + vbCrLf + " Membership No: " + SMSNode.Attributes("Alternatecode").Value + vbCrLf + " Opening Points: " + SMSNode.Attributes("OpeningPoints").Value + vbCrLf
                 ErrChk = "12"
-                Message += " Current Points : " + SMSNode.Attributes("PointsCollected").Value + vbCrLf + " Total Points :" + SMSNode.Attributes("PointsAvailable").Value + vbCrLf + " Current Redeem :" + SMSNode.Attributes("RedeemPoints").Value + vbCrLf + " Closing Points :" + SMSNode.Attributes("ClosingPoints").Value + ""
+                Message += " Current Points : " + SMSNode.Attributes("PointsCollected").Value + vbCrLf + " Total Points :" + SMSNode.Attributes("PointsAvailable").Value + vbCrLf + " Current Redeem :" + SMSNode.Attributes("RedeemPoints").Value + vbCrLf + " Closing Points :" + SMSNode.Attributes("ClosingPoints").Value
                 ErrChk = "13"
                 ' hh is a 12-hour clock with an AM/PM marker; the separators and the marker come
                 ' from the current culture.
